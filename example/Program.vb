@@ -28,6 +28,5 @@ Module Program
         Next
 
         biblioteca.WriteXml(Console.Out, XmlWriteMode.WriteSchema)
-        Console.WriteLine()
     End Sub
 End Module
